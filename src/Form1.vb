@@ -77,25 +77,35 @@ Public Class Form1
 
         印刷プレビューダイアログ.DesktopLocation = New System.Drawing.Point(0, 0)
         印刷プレビューダイアログ.Document = pd
-        ' Takes the preview's toolbar as Controls(1) and replaces its first button. Printing from
-        ' the preview then goes through printer selection first.
-        Dim tb As ToolStrip = CType(印刷プレビューダイアログ.Controls(1), ToolStrip)
+        ' Takes the preview's toolbar and replaces its first button. Printing from the preview then
+        ' goes through printer selection first. Under Mono the toolbar is a ToolBar at Controls(0),
+        ' elsewhere a ToolStrip at Controls(1).
+        If TypeOf 印刷プレビューダイアログ.Controls(0) Is ToolBar Then
+            Dim bar As ToolBar = CType(印刷プレビューダイアログ.Controls(0), ToolBar)
+            Dim barPrint As New ToolBarButton()
+            barPrint.ImageIndex = bar.Buttons(0).ImageIndex
+            barPrint.ToolTipText = "プリンタ選択"
+            bar.Buttons(0) = barPrint
+            AddHandler bar.ButtonClick, Sub(s As Object, ev As ToolBarButtonClickEventArgs) If ev.Button Is barPrint Then print_start(s, ev)
+        Else
+            Dim tb As ToolStrip = CType(印刷プレビューダイアログ.Controls(1), ToolStrip)
 
-        Dim btnImage As System.Drawing.Image = tb.Items.Item(0).Image
-        Dim btnPrint As ToolStripButton = New ToolStripButton()
-        btnPrint.DisplayStyle = ToolStripItemDisplayStyle.Image
-        btnPrint.Image = btnImage
-        btnPrint.ImageTransparentColor = System.Drawing.Color.Magenta
-        btnPrint.Name = "ToolStripButton1"
-        btnPrint.Size = New System.Drawing.Size(23, 22)
-        btnPrint.Text = "プリンタ選択"
+            Dim btnImage As System.Drawing.Image = tb.Items.Item(0).Image
+            Dim btnPrint As ToolStripButton = New ToolStripButton()
+            btnPrint.DisplayStyle = ToolStripItemDisplayStyle.Image
+            btnPrint.Image = btnImage
+            btnPrint.ImageTransparentColor = System.Drawing.Color.Magenta
+            btnPrint.Name = "ToolStripButton1"
+            btnPrint.Size = New System.Drawing.Size(23, 22)
+            btnPrint.Text = "プリンタ選択"
 
-        ' 新しいボタンに置き換える
-        tb.Items.RemoveAt(0)
-        tb.Items.Insert(0, btnPrint)
+            ' 新しいボタンに置き換える
+            tb.Items.RemoveAt(0)
+            tb.Items.Insert(0, btnPrint)
 
-        ' ボタンイベントの設定
-        AddHandler btnPrint.Click, AddressOf print_start
+            ' ボタンイベントの設定
+            AddHandler btnPrint.Click, AddressOf print_start
+        End If
 
         prtDialog.PrinterSettings = New System.Drawing.Printing.PrinterSettings
         ' Links the dialog to pd so the printer the user picks is used by pd.Print.
@@ -105,10 +115,15 @@ Public Class Form1
 
     Private Sub print_start(ByVal sender As System.Object, ByVal e As System.EventArgs)
         '印刷ボタンがクリックされたときは、印刷ダイアログを表示する
+        ' Mono's preview leaves its own controller on pd, so printing sets a printer's controller
+        ' and gives the preview's back afterwards.
+        Dim previewController As PrintController = pd.PrintController
+        pd.PrintController = New StandardPrintController
         If prtDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             '印刷を開始する
             pd.Print()
         End If
+        pd.PrintController = previewController
     End Sub
 
     Private Sub pd_BeginPrint(ByVal sender As System.Object, ByVal e As System.Drawing.Printing.PrintEventArgs)
