@@ -13,15 +13,11 @@ Public Class Form1Tests
         Dim pd As PrintDocument = CType(Member(form, "pd"), PrintDocument)
         AddHandler pd.PrintPage, Sub() pages += 1
         AddHandler pd.EndPrint, Sub() runs += 1
-        UseDatabase(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "販売管理C.mdb"))
+        UseDatabase(form, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "販売管理C.mdb"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         form.Dispose()
-    End Sub
-
-    Private Sub UseDatabase(ByVal file As String)
-        SetMember(form, "db", New DbAccess(file))
     End Sub
 
     Private Sub ClickPrint()
@@ -115,14 +111,14 @@ Public Class Form1Tests
     <Fact>
     Public Sub UnopenableOrUnqueryableDatabaseShowsDbErrorAndNoPage()
         Dim missing As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), "販売管理C.mdb")
-        UseDatabase(missing)
+        UseDatabase(form, missing)
         Dim messages As List(Of String) = Preview(AddressOf ClickPrint)
         Assert.NotEmpty(messages)
         Assert.All(messages, Sub(m) Assert.Equal(CType(Member(form, "db"), DbAccess).myError, m))
         Assert.False(File.Exists(missing))
 
         Dim empty As String = Path.GetTempFileName()
-        UseDatabase(empty)
+        UseDatabase(form, empty)
         messages = Preview(AddressOf ClickPrint)
         Assert.Contains("no such table", messages(0))
         Assert.Equal(0, pages)
@@ -139,7 +135,7 @@ Public Class Form1Tests
                                          "insert into コード名称マスタ values (1, '10', '男性');", conn)
             cmd.ExecuteNonQuery()
         End Using
-        UseDatabase(file)
+        UseDatabase(form, file)
         Assert.Equal({"印字データが存在しません"}, Preview(AddressOf ClickPrint).Distinct())
         Assert.Equal(0, pages)
     End Sub

@@ -7,15 +7,11 @@ Public Class FormProgTests
 
     Public Sub New()
         Act(AddressOf form.Show)
-        UseDatabase(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "販売管理C.mdb"))
+        UseDatabase(form, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "販売管理C.mdb"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         form.Dispose()
-    End Sub
-
-    Private Sub UseDatabase(ByVal file As String)
-        SetMember(form, "db", New DbAccess(file))
     End Sub
 
     ' act の間に出たメッセージボックスを閉じて、その文を shown に残す
@@ -52,7 +48,7 @@ Public Class FormProgTests
 
     <Fact>
     Public Sub UnopenableDatabaseShowsDbError()
-        UseDatabase(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), "販売管理C.mdb"))
+        UseDatabase(form, Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), "販売管理C.mdb"))
         Lookup("1001")
         Assert.Equal({CType(Member(form, "db"), DbAccess).myError}, shown)
         Assert.NotEmpty(shown(0))

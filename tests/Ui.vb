@@ -13,6 +13,11 @@ Module Ui
         o.GetType().GetField(name, Flags).SetValue(o, value)
     End Sub
 
+    ' フォームの db を file のデータベースにする
+    Sub UseDatabase(ByVal form As Form, ByVal file As String)
+        SetMember(form, "db", New DbAccess(file))
+    End Sub
+
     ' Protected な OnXxx(EventArgs) を呼んでイベントを起こす
     Sub Raise(ByVal c As Object, ByVal method As String, ByVal e As EventArgs)
         c.GetType().GetMethod(method, Flags).Invoke(c, New Object() {e})
