@@ -305,8 +305,7 @@ Public Class Form1
             bOption = True
         Else
             PrString(LineNo, 300, "合計")
-            Dim st As String = ("         " & Ksum.ToString("#,0"))
-            st = st.Substring(st.Length - 9)
+            Dim st As String = Ksum.ToString("#,0").PadLeft(9)
             PrString(LineNo, 356, st)
 
             Ksum = 0                                            '   集計変数のクリア

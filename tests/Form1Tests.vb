@@ -63,6 +63,14 @@ Public Class Form1Tests
         Dim pdfs As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Dim before As Integer = If(Directory.Exists(pdfs), Directory.GetFiles(pdfs, "*.pdf").Length, 0)
         Dim answers As New Queue(Of String)({"Cancel", "OK"})
+        ' 製造部の給与を４倍にして、所属計を１千万円以上にする
+        Dim copy As String = Path.GetTempFileName()
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "販売管理C.mdb"), copy, True)
+        Using conn As New SqliteConnection("Data Source=" & copy)
+            conn.Open()
+            Call New SqliteCommand("update 社員マスタ set 給与 = 給与 * 4 where 所属 = '30'", conn).ExecuteNonQuery()
+        End Using
+        UseDatabase(form, copy)
         Dim clicked As Boolean = False
         WithDialogs(AddressOf ClickPrint,
                     Sub(dlg)
@@ -97,6 +105,7 @@ Public Class Form1Tests
         Assert.Equal(2, sheets.Length)
         ' 営業部の合計が入らなかった１ページ目の次は、その所属の見出しと合計から始まる
         Assert.Matches("所属\s+営業部\s+合計\s+3,988,000\s+所属\s+製造部", sheets(1))
+        Assert.Matches("合計\s+11,272,000", sheets(1))
         Assert.Contains("1001", sheets(0))
         Assert.Contains("320,000", sheets(0))
     End Sub
